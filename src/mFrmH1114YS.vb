@@ -57,7 +57,11 @@ Public Class mFrmH1114YS
     Private Const C_PGMID As String = "H1114YS"
 
     Public Shared Sub Main()
-        Call System.Windows.Forms.Application.Run(New mFrmH1114YS)
+        Dim frm As New mFrmH1114YS
+        ' F1 closes this form from inside the dialog's modal loop, and under Mono that loop takes
+        ' the quit message; the program's message loop is ended here instead.
+        AddHandler frm.FormClosed, Sub() System.Windows.Forms.Application.ExitThread()
+        Call System.Windows.Forms.Application.Run(frm)
     End Sub
 
     ''' <summary>
@@ -228,6 +232,8 @@ Public Class mFrmH1114YS
         ' so the definition file has to be read after this line.
         mstrCommand = Command()
         Call subXml_画面定義_Read()
+        ' An unreadable definition closes the form, and subClose has released the objects below.
+        If gobjCommDB Is Nothing Then Exit Sub
         '----------------------------------------------------------------------------
         'システムテーブル取得
         '----------------------------------------------------------------------------
@@ -252,6 +258,9 @@ Public Class mFrmH1114YS
     End Sub
     Private Sub FrmH1114YS_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         Dim intI As Integer
+
+        ' Mono raises Shown even for a form that Load has already closed.
+        If gobjCommDB Is Nothing Then Exit Sub
 
         ' Change handlers return at once while this flag is True, so setting up the dialog
         ' triggers no handler logic. It is cleared just before ShowDialog.

@@ -72,6 +72,27 @@ Friend Module TestProgram
             kaisya, tenpo, siire, sDate, jan, kubn, itak, kosu, dkin, dkins)
     End Sub
 
+    ''' <summary>The day offset days from today, as yyyyMMdd.</summary>
+    Friend Function DaysFromToday(offset As Integer) As Integer
+        Return CInt(Format(Today.AddDays(offset), "yyyyMMdd"))
+    End Function
+
+    ''' <summary>An automatic run before noon steps its To date back one day.</summary>
+    Friend Function AutomaticTo(dateTo As Integer) As Integer
+        Dim datTo As Date = Date.ParseExact(CStr(dateTo), "yyyyMMdd", Nothing)
+        Return CInt(Format(If(Now.Hour < 12, datTo.AddDays(-1), datTo), "yyyyMMdd"))
+    End Function
+
+    Friend Function LastProcessed(kaisya As Integer) As Integer
+        Return CInt(Sql("SELECT VALUE1 FROM SNAME WHERE KAISYA = @p0 AND MAIN = 999 AND SUB = 434", kaisya).Rows(0)(0))
+    End Function
+
+    ''' <summary>Rows of SITZT (by slip) or SITZM (by slip and line) of a company.</summary>
+    Friend Function Slips(kaisya As Integer, Optional table As String = "SITZT") As DataRow()
+        Dim order As String = If(table = "SITZM", "SEQ, LINE", "SEQ")
+        Return Sql("SELECT * FROM " & table & " WHERE KAISYA = @p0 ORDER BY " & order, kaisya).Rows.Cast(Of DataRow)().ToArray()
+    End Function
+
     Friend Function LogLines() As String()
         Return If(File.Exists(LogFile), File.ReadAllLines(LogFile, Shift_JIS), New String() {})
     End Function
@@ -160,7 +181,16 @@ Friend Module TestProgram
                     run.Dialog.Close()
                     frm.Close()
                 ElseIf pending.Count > 0 AndAlso run.Dialog.Visible Then
-                    pending.Dequeue()(run.Dialog)
+                    ' Posted, not run here: a tick does not come again while one runs, and a step may
+                    ' open a modal window that the next tick answers.
+                    Dim stepNow As Action(Of Frmプリント範囲.Frmプリント範囲) = pending.Dequeue()
+                    run.Dialog.BeginInvoke(New Action(Sub()
+                                                          Try
+                                                              stepNow(run.Dialog)
+                                                          Catch ex As Exception
+                                                              failure = If(failure, ex)
+                                                          End Try
+                                                      End Sub))
                 End If
             End Sub
         AddHandler Application.ThreadException, onError

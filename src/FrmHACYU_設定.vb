@@ -19,7 +19,7 @@ Public Class FrmHACYU_設定
         Me.Text = "設定"
         Me.ClientSize = New Size(420, 100)
         Me.FormBorderStyle = FormBorderStyle.FixedDialog
-        Me.StartPosition = FormStartPosition.CenterParent
+        Me.StartPosition = FormStartPosition.CenterScreen
         Me.Controls.Add(New Label With {.Text = "プリンター", .Location = New Point(10, 23), .AutoSize = True})
         Me.Controls.Add(txtプリンター)
         Me.Controls.Add(btn登録)

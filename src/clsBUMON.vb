@@ -22,17 +22,12 @@ Public Class clsBUMON
         Dim cmd As New OracleCommand("SELECT SIRTAX FROM BUMON WHERE KAISYA = :KAISYA AND CD = :CD", mcnnMate)
         cmd.Parameters.Add(New OracleParameter("KAISYA", mudtBUMON(0).mintKAISYA))
         cmd.Parameters.Add(New OracleParameter("CD", mudtBUMON(0).mintCD))
-        Try
-            Dim objValue As Object = cmd.ExecuteScalar()
-            If objValue Is Nothing Then
-                Return False
-            End If
-            mudtBUMON(0).mintSIRTAX = CInt(objValue)
-            Return True
-        Catch ex As Exception
-            Call mobjcommDB.psbログ出力ERR(gstrPGMID, cmd.CommandText)
+        Dim objValue As Object = mobjcommDB.fncSQL_Value(cmd)
+        If objValue Is Nothing Then
             Return False
-        End Try
+        End If
+        mudtBUMON(0).mintSIRTAX = CInt(objValue)
+        Return True
     End Function
 
 End Class

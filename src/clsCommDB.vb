@@ -103,16 +103,25 @@ Namespace clsCommDB
             Dim cmd As New OracleCommand("SELECT MSG FROM MSGM WHERE CD BETWEEN :CD_S AND :CD_E ORDER BY CD", mcnnMate)
             cmd.Parameters.Add(New OracleParameter("CD_S", intFrom))
             cmd.Parameters.Add(New OracleParameter("CD_E", intTo))
+            Dim objMsg As Object = fncSQL_Value(cmd)
+            If objMsg Is Nothing Then
+                Return False
+            End If
+            mstrMsg_1 = CStr(objMsg)
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' The first value of the first row; Nothing when there is none, or when the query fails
+        ''' (the SQL is logged then).
+        ''' </summary>
+        Friend Function fncSQL_Value(ByVal cmd As OracleCommand) As Object
             Try
-                Dim objMsg As Object = cmd.ExecuteScalar()
-                If objMsg Is Nothing OrElse IsDBNull(objMsg) Then
-                    Return False
-                End If
-                mstrMsg_1 = CStr(objMsg)
-                Return True
+                Dim objValue As Object = cmd.ExecuteScalar()
+                Return If(IsDBNull(objValue), Nothing, objValue)
             Catch ex As Exception
                 Call psbログ出力ERR(gstrPGMID, cmd.CommandText)
-                Return False
+                Return Nothing
             End Try
         End Function
 

@@ -22,17 +22,12 @@ Public Class clsSNAME
             cmd.Parameters.Add(New OracleParameter("MAIN", .mintMAIN))
             cmd.Parameters.Add(New OracleParameter("SUB", .mlngSUB))
         End With
-        Try
-            Dim objValue As Object = cmd.ExecuteScalar()
-            If objValue Is Nothing Then
-                Return False
-            End If
-            mudtSNAME(0).mdecVALUE1 = CDec(objValue)
-            Return True
-        Catch ex As Exception
-            Call mobjcommDB.psbログ出力ERR(gstrPGMID, cmd.CommandText)
+        Dim objValue As Object = mobjcommDB.fncSQL_Value(cmd)
+        If objValue Is Nothing Then
             Return False
-        End Try
+        End If
+        mudtSNAME(0).mdecVALUE1 = CDec(objValue)
+        Return True
     End Function
 
 End Class

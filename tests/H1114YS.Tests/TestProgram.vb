@@ -109,10 +109,24 @@ Friend Module TestProgram
     ''' once the dialog is shown; a message box is read and closed before the next step.
     ''' </summary>
     Friend Function RunProgram(strCommand As String, ParamArray steps() As Action(Of Frmプリント範囲.Frmプリント範囲)) As ProgramRun
+        Return Start(strCommand, Nothing, steps)
+    End Function
+
+    ''' <summary>A calling program: its own common object and open connection, automatic run.</summary>
+    Friend Function RunFromCaller(cnn As OracleConnection) As ProgramRun
+        Return Start("", Sub(frm)
+                             frm.PobjCommDB = New clsCommDB.mclsCommDB
+                             frm.PcnnMate = cnn
+                             frm.PblnAutoRun = True
+                         End Sub, {})
+    End Function
+
+    Private Function Start(strCommand As String, caller As Action(Of mFrmH1114YS), steps() As Action(Of Frmプリント範囲.Frmプリント範囲)) As ProgramRun
         Dim run As New ProgramRun
         Call NewGlobals()
         run.Dialog = gFrmプリント範囲
         Dim frm As New mFrmH1114YS
+        If caller IsNot Nothing Then caller(frm)
         AddHandler frm.Load, Sub()
                                  Dim fields() As String = Split(strCommand, ",")
                                  For i As Integer = 1 To 5
@@ -120,24 +134,6 @@ Friend Module TestProgram
                                  Next
                              End Sub
         Call Drive(run, frm, steps)
-        Return run
-    End Function
-
-    ''' <summary>A calling program: its own common object and open connection, automatic run.</summary>
-    Friend Function RunFromCaller(cnn As OracleConnection) As ProgramRun
-        Dim run As New ProgramRun
-        Call NewGlobals()
-        run.Dialog = gFrmプリント範囲
-        Dim frm As New mFrmH1114YS
-        frm.PobjCommDB = New clsCommDB.mclsCommDB
-        frm.PcnnMate = cnn
-        frm.PblnAutoRun = True
-        AddHandler frm.Load, Sub()
-                                 For i As Integer = 1 To 5
-                                     gudtCommandData(i).mstrConnand = Nothing
-                                 Next
-                             End Sub
-        Call Drive(run, frm, {})
         Return run
     End Function
 

@@ -683,7 +683,7 @@ Partial Public Class mFrmH1114YS
 
         Else
             strData = Split(mXml画面定義.Xml年月日５, ",")       '年月日
-            Call sub各項目定義変換処理(strData, 23)
+            Call sub各項目定義変換処理(strData, 24)
         End If
 
         If mXml画面定義.Xml店舗１ = Nothing Then
@@ -697,7 +697,7 @@ Partial Public Class mFrmH1114YS
 
         Else
             strData = Split(mXml画面定義.Xmlテンダー, ",")       'テンダー
-            Call sub各項目定義変換処理(strData, 23)
+            Call sub各項目定義変換処理(strData, 25)
         End If
 
         strData = Split(mXml画面定義.Xmlチェック1, ",")       'チェックボックス
@@ -1184,10 +1184,10 @@ Partial Public Class mFrmH1114YS
     '************************************************************************************
     Public Sub gFrmプリント範囲_ShownGo()
         With gFrmプリント範囲
-            ' The start date is the day after the last processed date read in Load. gintDate must
-            ' be a valid yyyyMMdd number; Format with "0000/00/00" turns it into a date string for
-            ' CDate.
-            .txt日付From.Text = Format(CDate(Format(gintDate, "0000/00/00")).AddDays(1), "yyyy/MM/dd")
+            ' The start date is the day after the last processed date read in Load; Format with
+            ' "0000/00/00" turns the yyyyMMdd number into a date string for CDate. Without a last
+            ' processed date (0) the dialog's own start date stays.
+            If gintDate <> 0 Then .txt日付From.Text = Format(CDate(Format(gintDate, "0000/00/00")).AddDays(1), "yyyy/MM/dd")
             ' In automatic mode the dialog runs the job by itself and closes without operator
             ' input.
             If gblnAutoRun = False Then
@@ -1398,7 +1398,7 @@ gFrmプリント範囲_Chk2Chg_Exit:
             If (.txt店舗To.Visible) Then
                 gintTenpo_E = CInt(.txt店舗To.Text)     '店舗
             Else
-                gintTenpo_E = mintTenpo_S
+                gintTenpo_E = gintTenpo_S
             End If
             ' These global ranges drive both the sales query and the delete statements, so they
             ' must stay unchanged between fetch and write.
@@ -2204,6 +2204,7 @@ gFrmプリント範囲_Chk2Chg_Exit:
 
                     objRow.Item("MAKER") = CInt(.Item("MAKER"))
                     objRow.Item("BUMON") = CInt(.Item("BUMON"))
+                    objRow.Item("TOKUBAI") = CInt(.Item("TOKUBAI"))
                     objRow.Item("HINBAN") = CStr(.Item("HINBAN"))
                     objRow.Item("COLOR") = CStr(.Item("COLOR"))
                     objRow.Item("SSIZE") = CStr(.Item("SSIZE"))

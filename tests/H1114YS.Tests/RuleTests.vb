@@ -1,3 +1,5 @@
+Imports H1114YS
+
 ''' <summary>The rules of the slip creation, through automatic runs of stores 1–9 up to 2026/12/10.</summary>
 Public Class RuleTests
 
@@ -17,13 +19,14 @@ Public Class RuleTests
         Sale(41, 100, 20261201, 4901, 1, 3, 100, 110)
         Sale(41, 100, 20261201, 4901, 1, 1, 120, 132)
         Sale(41, 100, 20261201, 4901, 2, 1, 100, 110)
+        Sql("UPDATE URTZM SET TOKUBAI = 1 WHERE KAISYA = 41 AND DKIN = 120")
         RunTo20261210()
 
         Dim lines() As DataRow = Slips(41, "SITZM")
-        Dim columns() As String = {"KUBN", "LINE", "DKIN", "KOSU", "DKEI", "DKEIS", "DKEIN", "UKEI"}
-        Assert.Equal({1D, 1D, 100D, 5D, 500D, 550D, 500D, 1000D}, Values(lines(0), columns))
-        Assert.Equal({1D, 2D, 120D, 1D, 120D, 132D, 120D, 240D}, Values(lines(1), columns))
-        Assert.Equal({2D, 1D, 100D, -1D, -100D, -110D, -100D, -200D}, Values(lines(2), columns))
+        Dim columns() As String = {"KUBN", "LINE", "DKIN", "KOSU", "DKEI", "DKEIS", "DKEIN", "UKEI", "TOKUBAI"}
+        Assert.Equal({1D, 1D, 100D, 5D, 500D, 550D, 500D, 1000D, 0D}, Values(lines(0), columns))
+        Assert.Equal({1D, 2D, 120D, 1D, 120D, 132D, 120D, 240D, 1D}, Values(lines(1), columns))
+        Assert.Equal({2D, 1D, 100D, -1D, -100D, -110D, -100D, -200D, 0D}, Values(lines(2), columns))
         Assert.Equal(3, lines.Length)
         Assert.Equal({1D, 2D}, Slips(41).Select(Function(t) CDec(t("KUBN"))).ToArray())
     End Sub
@@ -84,6 +87,21 @@ Public Class RuleTests
         Assert.Equal({0D, 220D, 220D}, Values(slip(1), "TAXKKIN", "TDKEIS", "TDKEIN"))
         Dim inclusive As DataRow = Slips(44, "SITZM").Last()
         Assert.Equal({1D, 110D, 220D, 220D, 440D, 200D}, Values(inclusive, "TAXKUBN", "DKINN", "DKEIN", "UKINN", "UKEIN", "DKEI"))
+    End Sub
+
+    <Fact>
+    Public Sub WithTheStoreToBoxHiddenTheRunTakesTheFromStoreAlone()
+        NewCompany(48, 20261130)
+        Sale(48, 100, 20261201, 4901, 1, 1, 100, 110)
+        Sale(48, 100, 20261201, 4901, 1, 1, 100, 110, tenpo:=2)
+        Try
+            EditDefinition(Sub(ByRef definition As mFrmH1114YS.XmlData) definition.Xml店舗 = definition.Xml店舗.Replace(",000000001,", ",000000000,"))
+            RunTo20261210()
+        Finally
+            File.Delete(DefinitionFile)
+        End Try
+
+        Assert.Equal({1D}, Slips(48).Select(Function(t) CDec(t("TENPO"))).ToArray())
     End Sub
 
     <Fact>

@@ -20,29 +20,27 @@ Public Class StartTests
         Assert.Equal({"委託売上より仕入作成", "H1114YS"}, header.Take(2).ToArray())
         Assert.Equal({"店舗番号:", "1", "端末番号:", "1", "担当者:", "00001"}, header.Skip(3).ToArray())
         Assert.Equal({"F1 終了", "F3 中止", "F12 実行", "F1  担当者", "F5  設定"}, keys)
+
+        ' Without a last processed date the dialog still opens, from today.
+        Sql("DELETE FROM SNAME WHERE KAISYA = 21 AND SUB = 434")
+        RunProgram("", Sub(dlg) dateFrom = dlg.txt日付From.Text, Sub(dlg) Press(dlg, 1))
+        Assert.Equal(Format(Today, "yyyy/MM/dd"), dateFrom)
     End Sub
 
     <Fact>
     Public Sub ScreenDefinitionIsWrittenWhenMissingAndAnEditedLabelOrFlagShows()
         NewCompany(22, 20261130)
-        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(mFrmH1114YS.XmlData))
         Try
-            File.Delete(DefinitionFile)
-            RunProgram("", Sub(dlg) Press(dlg, 1))
-            Dim definition As mFrmH1114YS.XmlData
-            Using reader As New StreamReader(DefinitionFile, Shift_JIS)
-                definition = CType(serializer.Deserialize(reader), mFrmH1114YS.XmlData)
-            End Using
-            Assert.Contains("委託売上より仕入作成", definition.Xmlタイトル)
-
-            definition.Xml仕入先 = definition.Xml仕入先.Replace("仕入先*:", "取引先*:")
-            definition.Xml年月 = definition.Xml年月.Replace("基準年月*:     ,0000,", "基準年月*:     ,0001,")
-            Using writer As New StreamWriter(DefinitionFile, False, Shift_JIS)
-                serializer.Serialize(writer, definition)
-            End Using
+            EditDefinition(Sub(ByRef definition As mFrmH1114YS.XmlData)
+                               Assert.Contains("委託売上より仕入作成", definition.Xmlタイトル)
+                               definition.Xml仕入先 = definition.Xml仕入先.Replace("仕入先*:", "取引先*:")
+                               definition.Xml年月 = definition.Xml年月.Replace("基準年月*:     ,0000,", "基準年月*:     ,0001,")
+                               ' The fifth date and the tender entries come after it and have slots of their own.
+                               definition.Xml年月日４ = definition.Xml年月日４.Replace("年月日４*: ,0000,", "年月日４*: ,0001,")
+                           End Sub)
             Dim labels() As String = Nothing
             RunProgram("", Sub(dlg) labels = Shown(dlg), Sub(dlg) Press(dlg, 1))
-            Assert.Equal({"店舗*:", "基準年月*:", "処理日付*:", "取引先*:"}, labels.Select(Function(t) t.Trim(" "c, "　"c)).ToArray())
+            Assert.Equal({"店舗*:", "基準年月*:", "処理日付*:", "取引先*:", "年月日４*:"}, labels.Select(Function(t) t.Trim(" "c, "　"c)).ToArray())
         Finally
             File.Delete(DefinitionFile)
         End Try

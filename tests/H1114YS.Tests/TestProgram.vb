@@ -97,6 +97,26 @@ Friend Module TestProgram
         Return If(File.Exists(LogFile), File.ReadAllLines(LogFile, Shift_JIS), New String() {})
     End Function
 
+    Friend Delegate Sub DefinitionEdit(ByRef definition As mFrmH1114YS.XmlData)
+
+    ''' <summary>
+    ''' The screen definition as the program writes it at its first start, then changed by edit.
+    ''' The caller deletes the file when done.
+    ''' </summary>
+    Friend Sub EditDefinition(edit As DefinitionEdit)
+        Dim serializer As New XmlSerializer(GetType(mFrmH1114YS.XmlData))
+        Dim definition As mFrmH1114YS.XmlData
+        File.Delete(DefinitionFile)
+        RunProgram("", Sub(dlg) Press(dlg, 1))
+        Using reader As New StreamReader(DefinitionFile, Shift_JIS)
+            definition = CType(serializer.Deserialize(reader), mFrmH1114YS.XmlData)
+        End Using
+        edit(definition)
+        Using writer As New StreamWriter(DefinitionFile, False, Shift_JIS)
+            serializer.Serialize(writer, definition)
+        End Using
+    End Sub
+
     ''' <summary>What a run left: the message boxes it showed and the dialog it used.</summary>
     Friend Class ProgramRun
         Friend ReadOnly Messages As New List(Of String)

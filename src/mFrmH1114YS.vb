@@ -1078,15 +1078,15 @@ Partial Public Class mFrmH1114YS
     End Property
 
     Private Sub subMainDataTable_Set()
-        Dim User(5) As DataColumn
+        Dim dtcKey(5) As DataColumn
         gdtbMain.Clear()
 
-        User(0) = gdtbMain.Columns.Add("SIIRE", GetType(System.Int32))
-        User(1) = gdtbMain.Columns.Add("TENPO", GetType(System.Int32))
-        User(2) = gdtbMain.Columns.Add("SDATE", GetType(System.Int32))
-        User(3) = gdtbMain.Columns.Add("JAN", GetType(System.Int64))
-        User(4) = gdtbMain.Columns.Add("KUBN", GetType(System.Int32))
-        User(5) = gdtbMain.Columns.Add("DKINN", GetType(System.Decimal))
+        dtcKey(0) = gdtbMain.Columns.Add("SIIRE", GetType(System.Int32))
+        dtcKey(1) = gdtbMain.Columns.Add("TENPO", GetType(System.Int32))
+        dtcKey(2) = gdtbMain.Columns.Add("SDATE", GetType(System.Int32))
+        dtcKey(3) = gdtbMain.Columns.Add("JAN", GetType(System.Int64))
+        dtcKey(4) = gdtbMain.Columns.Add("KUBN", GetType(System.Int32))
+        dtcKey(5) = gdtbMain.Columns.Add("DKINN", GetType(System.Decimal))
 
         gdtbMain.Columns("SIIRE").DefaultValue = 0
         gdtbMain.Columns("TENPO").DefaultValue = 0
@@ -1096,7 +1096,7 @@ Partial Public Class mFrmH1114YS
         gdtbMain.Columns("DKINN").DefaultValue = 0
         ' The primary key gives one row per supplier, store, date, type, item and net unit price.
         ' Find in SubURTZ_To_gdtbMAIN merges sales on this key.
-        gdtbMain.PrimaryKey = User
+        gdtbMain.PrimaryKey = dtcKey
 
         ' Columns after the key default to 0, so new rows and running sums need no null checks.
         gdtbMain.Columns.Add("SOUGAKU", GetType(System.Int32))
@@ -1168,12 +1168,12 @@ Partial Public Class mFrmH1114YS
     End Sub
 
     Private Sub subSiireDataTable_Set()
-        Dim User(1) As DataColumn
-        User(0) = gdtbSiire.Columns.Add("SIIRE", GetType(System.Int32))
+        Dim dtcKey(1) As DataColumn
+        dtcKey(0) = gdtbSiire.Columns.Add("SIIRE", GetType(System.Int32))
         gdtbSiire.Columns("SIIRE").DefaultValue = 0
-        User(1) = gdtbSiire.Columns.Add("TENPO", GetType(System.Int32))
+        dtcKey(1) = gdtbSiire.Columns.Add("TENPO", GetType(System.Int32))
         gdtbSiire.Columns("TENPO").DefaultValue = 0
-        gdtbSiire.PrimaryKey = User
+        gdtbSiire.PrimaryKey = dtcKey
 
         gdtbSiire.Columns.Add("SDATE", GetType(System.Int32))
         gdtbSiire.Columns("SDATE").DefaultValue = 0
@@ -1246,7 +1246,7 @@ Partial Public Class mFrmH1114YS
     End Sub
 
     Public Sub gFrmプリント範囲_Rbn1Chg(ByVal e As Integer)       '項目選択　商品などの選択
-        If mblnFrmChg_Cancel = True Then GoTo gFrm選択画面_Rbn1Chg_Exit
+        If mblnFrmChg_Cancel = True Then GoTo gFrmプリント範囲_Rbn1Chg_Exit
 
         With gFrmプリント範囲
             Select Case e
@@ -1258,7 +1258,7 @@ Partial Public Class mFrmH1114YS
             End Select
         End With
 
-gFrm選択画面_Rbn1Chg_Exit:
+gFrmプリント範囲_Rbn1Chg_Exit:
 
     End Sub
     Public Sub gFrmプリント範囲_Rbn2Chg(ByVal e As Integer)       '項目選択　横軸、縦
@@ -1277,7 +1277,7 @@ gFrmプリント範囲_Rbn2Chg_Exit:
 
     End Sub
     Public Sub gFrmプリント範囲_Rbn3Chg(ByVal e As Integer)
-        If mblnFrmChg_Cancel = True Then GoTo gFrmプリント範囲_Rbn4_Exit
+        If mblnFrmChg_Cancel = True Then GoTo gFrmプリント範囲_Rbn3Chg_Exit
 
         Select Case e                      '高速
             Case 4
@@ -1288,7 +1288,7 @@ gFrmプリント範囲_Rbn2Chg_Exit:
 
         End Select
 
-gFrmプリント範囲_Rbn4_Exit:
+gFrmプリント範囲_Rbn3Chg_Exit:
     End Sub
 
     Public Sub gFrmプリント範囲_Chk1Chg(ByVal e As Integer)
@@ -1471,7 +1471,7 @@ gFrmプリント範囲_Chk2Chg_Exit:
 
         Dim intI As Integer
 
-        Dim intSEQ_old As Integer = 0
+        Dim intSIIRE_old As Integer = 0
         Dim intS_Date_old As Integer = 0
         Dim intKubn_old As Integer = 0
 
@@ -1480,7 +1480,7 @@ gFrmプリント範囲_Chk2Chg_Exit:
         Dim intS_Date As Integer
         Dim intDAIBUN As Integer
         Dim intSEQ_999 As Integer
-        Dim intMoniterSEQ_999 As Integer
+        Dim intMoniterSEQ_888 As Integer
         Dim intCounter As Integer = 0
         Dim intTENPO_old As Integer = 0
         Dim intTENPO As Integer
@@ -1498,7 +1498,7 @@ gFrmプリント範囲_Chk2Chg_Exit:
             ' A new slip starts whenever supplier, store, date or type differs from the previous
             ' row. The previous values start at 0, and the query only returns KUBN 1 or 2, so the
             ' first row always opens a slip.
-            If intSIIRE <> intSEQ_old Or intTENPO <> intTENPO_old Or intS_Date <> intS_Date_old Or intKubn <> intKubn_old Then
+            If intSIIRE <> intSIIRE_old Or intTENPO <> intTENPO_old Or intS_Date <> intS_Date_old Or intKubn <> intKubn_old Then
                 intCounter = 0
                 With gobjCommDB
                     ' The values read after pfcGetSirtzSEQ_999 and pfcGetSirtzSEQ_888 become the
@@ -1506,7 +1506,7 @@ gFrmプリント範囲_Chk2Chg_Exit:
                     .pfcGetSirtzSEQ_999()
                     intSEQ_999 = .mintSirtzSEQ_999
                     .pfcGetSirtzSEQ_888()
-                    intMoniterSEQ_999 = .mintSirtzSEQ_888
+                    intMoniterSEQ_888 = .mintSirtzSEQ_888
                 End With
             End If
             ' A slip holds at most gintSIDENGYO lines, and the next line opens another slip with
@@ -1518,18 +1518,18 @@ gFrmプリント範囲_Chk2Chg_Exit:
                     .pfcGetSirtzSEQ_999()
                     intSEQ_999 = .mintSirtzSEQ_999
                     .pfcGetSirtzSEQ_888()
-                    intMoniterSEQ_999 = .mintSirtzSEQ_888
+                    intMoniterSEQ_888 = .mintSirtzSEQ_888
                 End With
 
             End If
             intCounter = intCounter + 1
 
             Row("SEQ") = intSEQ_999
-            Row("MoniterSEQ") = intMoniterSEQ_999
+            Row("MoniterSEQ") = intMoniterSEQ_888
             ' GYO is the line number inside the slip, from 1 up to gintSIDENGYO.
             Row("GYO") = intCounter
 
-            intSEQ_old = intSIIRE
+            intSIIRE_old = intSIIRE
             intTENPO_old = intTENPO
             intS_Date_old = intS_Date
             intKubn_old = intKubn
@@ -1941,14 +1941,14 @@ gFrmプリント範囲_Chk2Chg_Exit:
     '******************************************************************************
     '  SITZ being Insert
     '******************************************************************************
-    Private Function FncSITZ_Wite(ByVal intSEQ As Integer, ByVal mintMoniterSEQ As Integer) As Boolean
+    Private Function FncSITZ_Wite(ByVal intSEQ As Integer, ByVal intMoniterSEQ As Integer) As Boolean
 
         FncSITZ_Wite = True
 
         With gobjSITZ
             ' MoniterSEQ is set on gobjSITZ before the insert. The insert does not commit; the
             ' caller commits once all slips are in.
-            .mintMoniterSEQ = mintMoniterSEQ
+            .mintMoniterSEQ = intMoniterSEQ
             FncSITZ_Wite = .FncSITZ_Insert_NonCmmit(intSEQ)
         End With
 

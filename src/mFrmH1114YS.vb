@@ -1569,10 +1569,10 @@ gFrmプリント範囲_Chk2Chg_Exit:
             ' read. Running the same range again therefore replaces the slips instead of
             ' duplicating them.
             If FncSITZM_ITAKU_Clear() = True Then                       ' 委託データー取消
-                If FncSIZM_Wite_Main() = True Then
+                If FncSITZ_Write_Main() = True Then
                     ' The processed date is updated only after the slips are written. A failed run
                     ' keeps the previous date, so the next run starts from the same day.
-                    If FncSNAME_434_Wite() = True Then
+                    If FncSNAME_434_Write() = True Then
 
                     Else
                         Fnc委託仕入データ実行処理 = False
@@ -1652,8 +1652,8 @@ gFrmプリント範囲_Chk2Chg_Exit:
     ''' Stores the end date of this run as the last processed date. Load reads it back from the same
     ''' MAIN 999, SUB 434 row, and the next run's start date is the following day.
     ''' </summary>
-    Private Function FncSNAME_434_Wite() As Boolean
-        FncSNAME_434_Wite = True
+    Private Function FncSNAME_434_Write() As Boolean
+        FncSNAME_434_Write = True
 
         mstrSQL = ""
         mstrSQL = "UPDATE SNAME SET "
@@ -1664,11 +1664,11 @@ gFrmプリント範囲_Chk2Chg_Exit:
         mstrSQL = mstrSQL & "   AND MAIN   = 999 "
         mstrSQL = mstrSQL & "   AND SUB    = 434 "
 
-        FncSNAME_434_Wite = FncSQL_Write_Exec()
+        FncSNAME_434_Write = FncSQL_Write_Exec()
 
     End Function
 
-    Private Function FncSIZM_Wite_Main() As Boolean
+    Private Function FncSITZ_Write_Main() As Boolean
 
         Dim intGyo As Integer, I As Integer, j As Integer
         Dim intSEQ_Ken_old As Integer
@@ -1676,7 +1676,7 @@ gFrmプリント範囲_Chk2Chg_Exit:
         Dim intMoniterSEQ_old As Integer
         Dim intMoniterSEQ As Integer
         Dim Row As DataRow
-        FncSIZM_Wite_Main = True
+        FncSITZ_Write_Main = True
 
         With gobjSITZ
             .mintKaisya = gintIni会社
@@ -1698,10 +1698,10 @@ gFrmプリント範囲_Chk2Chg_Exit:
                 ' 0, so the first row never triggers a write.
                 If intSEQ_Ken_old > 0 Then
                     If intSEQ_Ken <> intSEQ_Ken_old Then
-                        If FncSITZ_Wite(intSEQ_Ken_old, intMoniterSEQ_old) = True Then
+                        If FncSITZ_Write(intSEQ_Ken_old, intMoniterSEQ_old) = True Then
                             intGyo = 0
                         Else
-                            FncSIZM_Wite_Main = False
+                            FncSITZ_Write_Main = False
                             ' The loop stops at the first failed insert, and the caller then skips
                             ' the commit.
                             Exit For
@@ -1720,10 +1720,10 @@ gFrmプリント範囲_Chk2Chg_Exit:
 
             ' The loop writes a slip only when the next one begins, so the last slip is written
             ' here.
-            If FncSIZM_Wite_Main = True Then
-                If FncSITZ_Wite(intSEQ_Ken_old, intMoniterSEQ_old) = True Then
+            If FncSITZ_Write_Main = True Then
+                If FncSITZ_Write(intSEQ_Ken_old, intMoniterSEQ_old) = True Then
                 Else
-                    FncSIZM_Wite_Main = False
+                    FncSITZ_Write_Main = False
                 End If
             End If
 
@@ -1941,15 +1941,15 @@ gFrmプリント範囲_Chk2Chg_Exit:
     '******************************************************************************
     '  SITZ being Insert
     '******************************************************************************
-    Private Function FncSITZ_Wite(ByVal intSEQ As Integer, ByVal intMoniterSEQ As Integer) As Boolean
+    Private Function FncSITZ_Write(ByVal intSEQ As Integer, ByVal intMoniterSEQ As Integer) As Boolean
 
-        FncSITZ_Wite = True
+        FncSITZ_Write = True
 
         With gobjSITZ
             ' MoniterSEQ is set on gobjSITZ before the insert. The insert does not commit; the
             ' caller commits once all slips are in.
             .mintMoniterSEQ = intMoniterSEQ
-            FncSITZ_Wite = .FncSITZ_Insert_NonCmmit(intSEQ)
+            FncSITZ_Write = .FncSITZ_Insert_NonCmmit(intSEQ)
         End With
 
     End Function
@@ -1981,7 +1981,7 @@ gFrmプリント範囲_Chk2Chg_Exit:
                 .CntFP.mcntFPintPbar(1) = 1
                 Call .CntFP.cntsubFP_Disp(6)
 
-                ' The grouping in subgdtbMain_SEQ_SET and FncSIZM_Wite_Main needs rows ordered by
+                ' The grouping in subgdtbMain_SEQ_SET and FncSITZ_Write_Main needs rows ordered by
                 ' supplier, store, date and type. Rows added through Find and Add are in arrival
                 ' order, so the table is rebuilt from a sorted view. Clone copies the schema and
                 ' primary key but no rows.

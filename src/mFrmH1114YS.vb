@@ -248,8 +248,6 @@ Public Class mFrmH1114YS
             ' subgdtbMain_SEQ_SET applies.
             If gintSIDENGYO = 0 Then
                 gintSIDENGYO = 100
-            Else
-                gintSIDENGYO = gintSIDENGYO
             End If
 
         End With
@@ -1010,8 +1008,6 @@ Partial Public Class mFrmH1114YS
     '****************************************************************
     Public Function FncSQL_Write_Exec() As Boolean
 
-        Dim intRtn As Integer
-
         '  Return 値初期化
 
         Try
@@ -1024,7 +1020,7 @@ Partial Public Class mFrmH1114YS
                 .CommandText = mstrSQL                              '       SQL文( SELECT・・・・ )
             End With
 
-            intRtn = mcmdMate.ExecuteNonQuery()
+            Call mcmdMate.ExecuteNonQuery()
 
             ' True means no exception was raised. A statement that affects no rows, such as an
             ' UPDATE with no matching SNAME row, still counts as success.
@@ -1216,7 +1212,7 @@ Partial Public Class mFrmH1114YS
         With gFrmプリント範囲
             datTo = CDate(.txt日付To.Text)
 
-            intNow = Format(Now, "HHmmdd")
+            intNow = Format(Now, "HHmmss")
 
             If intNow < 120000 Then
                 .txt日付To.Text = Format(datTo.AddDays(-1), "yyyy/MM/dd")
@@ -1323,8 +1319,6 @@ gFrmプリント範囲_Chk2Chg_Exit:
 
     Public Sub gFrmプリント範囲_Out(ByVal e As Integer)
 
-        Dim intI As Integer = 0
-
         ' Handlers are muted while a key is processed and released again at the end.
         mblnFrmChg_Cancel = True
 
@@ -1380,10 +1374,6 @@ gFrmプリント範囲_Chk2Chg_Exit:
 
     Private Function Fnc実行条件チェック() As Boolean
         Fnc実行条件チェック = True
-
-        Dim inrNengappi_F As Integer
-
-        inrNengappi_F = CInt(Replace(gFrmプリント範囲.txt日付From.Text, "/", ""))
 
     End Function
 
@@ -1478,7 +1468,6 @@ gFrmプリント範囲_Chk2Chg_Exit:
         Dim intSIIRE As Integer
         Dim intKubn As Integer
         Dim intS_Date As Integer
-        Dim intDAIBUN As Integer
         Dim intSEQ_999 As Integer
         Dim intMoniterSEQ_888 As Integer
         Dim intCounter As Integer = 0
@@ -1670,7 +1659,7 @@ gFrmプリント範囲_Chk2Chg_Exit:
 
     Private Function FncSITZ_Write_Main() As Boolean
 
-        Dim intGyo As Integer, I As Integer, j As Integer
+        Dim intGyo As Integer, I As Integer
         Dim intSEQ_Ken_old As Integer
         Dim intSEQ_Ken As Integer
         Dim intMoniterSEQ_old As Integer
